@@ -339,7 +339,7 @@ Public Class StartSplash
                             Else
                                 client.WriteLog(_logFile, $"        Registry key {regKeyProd.RegistryKey}:{regKeyProd.RegistrySubkey} does not equasl compare value.")
                             End If
-                        ElseIf regKeyProd.RegistrySubkeyCompareDataType = PreRequisiteRegistrySubkeyCompareDataType.Number Then
+                        ElseIf regKeyProd.RegistrySubkeyCompareDataType = PreRequisiteRegistrySubkeyCompareDataType.Numeric Then
                             If (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareDataType))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareValue))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareOperator))) AndAlso (IsNumeric(regKeyProd.RegistrySubkeyCompareValue)) Then
                                 client.WriteLog(_logFile, $"        Checking Registry key {regKeyProd.RegistryKey}:{regKeyProd.RegistrySubkey} numeric comparison")
                                 Dim numericValue As Long = registrySubkeyValue.ToString.Replace(".", String.Empty)
