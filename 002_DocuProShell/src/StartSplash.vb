@@ -56,6 +56,8 @@ Public Class StartSplash
             End If
         Catch ex As InvalidOperationException
 
+        Catch ex As NotImplementedException
+            ' Where there is no service manager, the WCF call that follows tells whether the service runs.
         End Try
     End Sub
 

@@ -25,6 +25,18 @@ Public Class UpdatePathForm
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' Only a folder that exists is accepted; otherwise the not-found notice shows and the form stays open.
+    ''' </summary>
+    Private Sub OkButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If IO.Directory.Exists(UpdateDirectoryTextBox.Text) Then
+            Me.DialogResult = Windows.Forms.DialogResult.OK
+            Me.Close()
+        Else
+            FailedDirectoryLabel.Visible = True
+        End If
+    End Sub
+
     Private Sub BrowseButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseButton.Click
         ' If the browse is cancelled, the path and the notice stay as they were.
         Using browse As FolderBrowserDialog = New FolderBrowserDialog
