@@ -86,8 +86,8 @@ Public Class ShellTests
             Dim definitionPath = Path.Combine(folder.Home, "ProductDefinition.xml")
             Dim definition =
                 <ProductDefinition>
-                    <%= _Prerequisite("Present key", "RegistryKey", _Keys(<RegistryKey>HKEY_LOCAL_MACHINE\SOFTWARE\DocuProTests\Missing</RegistryKey>, <RegistryKey><%= runtimeKey %></RegistryKey>)) %>
-                    <%= _Prerequisite("Missing key", "0", _Keys(<RegistryKey>HKEY_LOCAL_MACHINE\SOFTWARE\DocuProTests\Missing</RegistryKey>)) %>
+                    <%= _Prerequisite("Present key", "RegistryKey", _Keys(_Key("HKEY_LOCAL_MACHINE\SOFTWARE\DocuProTests\Missing"), _Key(runtimeKey))) %>
+                    <%= _Prerequisite("Missing key", "0", _Keys(_Key("HKEY_LOCAL_MACHINE\SOFTWARE\DocuProTests\Missing"))) %>
                     <%= _Prerequisite("Equal string", "RegistrySubKeyValue", _Keys(_ValueCompare(runtimeKey, "String", "4.8.1", "Equal"))) %>
                     <%= _Prerequisite("Other string", "RegistrySubKeyValue", _Keys(_ValueCompare(runtimeKey, "String", "4.7.2", "Equal"))) %>
                     <%= _Prerequisite("Newer number", "2", _Keys(_ValueCompare(runtimeKey, "Numeric", "472", "GreaterThanOrEqualTo"))) %>
@@ -131,17 +131,21 @@ Public Class ShellTests
     End Function
 
     Private Shared Function _Keys(ParamArray keys() As XElement) As XElement
-        Return <RegistryKeys><%= keys.Select(Function(x) <RegistryKeyElement><%= If(x.Name = "RegistryKey", x, x.Elements) %></RegistryKeyElement>) %></RegistryKeys>
+        Return <RegistryKeys><%= keys %></RegistryKeys>
+    End Function
+
+    Private Shared Function _Key(key As String) As XElement
+        Return <RegistryKeyElement><RegistryKey><%= key %></RegistryKey></RegistryKeyElement>
     End Function
 
     Private Shared Function _ValueCompare(key As String, dataType As String, value As String, compareOperator As String) As XElement
-        Return <Compare>
+        Return <RegistryKeyElement>
                    <RegistryKey><%= key %></RegistryKey>
                    <RegistrySubkey>Version</RegistrySubkey>
                    <RegistrySubkeyCompareDataType><%= dataType %></RegistrySubkeyCompareDataType>
                    <RegistrySubkeyCompareValue><%= value %></RegistrySubkeyCompareValue>
                    <RegistrySubkeyCompareOperator><%= compareOperator %></RegistrySubkeyCompareOperator>
-               </Compare>
+               </RegistryKeyElement>
     End Function
 
 End Class
