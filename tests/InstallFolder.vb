@@ -58,14 +58,14 @@ Public Class InstallFolder
     End Function
 
     ''' <summary>
-    ''' The command lines of the processes that run from this folder.
+    ''' The command lines of the processes that run from the given path.
     ''' </summary>
-    Public Function CommandLines() As Dictionary(Of Integer, String)
+    Public Shared Function CommandLines(path As String) As Dictionary(Of Integer, String)
         Dim result As New Dictionary(Of Integer, String)
         For Each procFolder In Directory.GetDirectories("/proc").Where(Function(x) IsNumeric(IO.Path.GetFileName(x)))
             Try
                 Dim commandLine = File.ReadAllText(procFolder & "/cmdline").Replace(vbNullChar, " ").Trim
-                If commandLine.Contains(Path) Then result.Add(CInt(IO.Path.GetFileName(procFolder)), commandLine)
+                If commandLine.Contains(path) Then result.Add(CInt(IO.Path.GetFileName(procFolder)), commandLine)
             Catch ex As IOException
             Catch ex As UnauthorizedAccessException
             End Try
@@ -92,7 +92,11 @@ Public Class InstallFolder
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each pid In CommandLines().Keys
+        Kill(Path)
+    End Sub
+
+    Public Sub Kill(path As String)
+        For Each pid In CommandLines(path).Keys
             Run("kill", "-9 " & pid).WaitForExit()
         Next
     End Sub

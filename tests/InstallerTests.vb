@@ -9,33 +9,37 @@ Public Class InstallerTests
     Private Const installUtil As String = "/usr/lib/mono/4.5/installutil.exe"
 
     ''' <summary>
-    ''' Mono's installutil hands the installer no Context, so nothing is saved, and Committed starts
-    ''' the shell with the defaults that CustomParameters reads for an empty saved state. Mono runs
-    ''' "folder\DocuProShell.exe" from the folder above, where the shell's dependencies are missing,
-    ''' so it stops again within a fraction of a second: its start is watched for closely.
+    ''' Driven in-process as Windows Installer drives it: a Context that names the assembly and holds the
+    ''' setup's values, then BeforeInstall, Install and Committed on one saved state. Committed starts the
+    ''' shell beside the DocuProShell assembly loaded here, by a "folder\DocuProShell.exe" path that Mono
+    ''' runs from the folder above, where the shell's dependencies are missing; so it stops again within a
+    ''' fraction of a second, and its start is watched for closely.
     ''' </summary>
     <Fact>
-    Public Sub InstallStartsTheShellWithTheSavedArguments()
-        Using folder As New InstallFolder
-            folder.Run("mono", installUtil & " DocuProShell.exe")
-            InstallFolder.WaitFor(Function() folder.CommandLines.Values.Any(Function(x) x.EndsWith(folder.Path & "\DocuProShell.exe empty true false")), pollMilliseconds:=2)
-        End Using
-    End Sub
-
-    ''' <summary>
-    ''' Driven as Windows' installutil drives it: a Context that names the assembly, then BeforeInstall.
-    ''' </summary>
-    <Fact>
-    Public Sub BeforeInstallDropsPendingRenamesOfTheInstallFolder()
+    Public Sub InstallDropsPendingRenamesAndStartsTheShellWithTheSetupsValues()
         Const sessionManager = "HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Session Manager"
+        Dim startedShell = Path.GetDirectoryName(GetType(InstallerClass).Assembly.Location) & "\DocuProShell.exe"
+        Dim currentDirectory = Environment.CurrentDirectory
         Using folder As New InstallFolder
-            Registry.SetValue(sessionManager, "PendingFileRenameOperations", {"/other/Keep.dll", Path.Combine(folder.Path, "Old.dll")})
-            Using installer As New InstallerClass
-                installer.Context = New InstallContext
-                installer.Context.Parameters("AssemblyPath") = folder.Shell
-                GetType(Installer).GetMethod("OnBeforeInstall", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(installer, {New Hashtable})
-            End Using
-            Assert.Equal({"/other/Keep.dll"}, Registry.GetValue(sessionManager, "PendingFileRenameOperations", Nothing))
+            Try
+                Registry.SetValue(sessionManager, "PendingFileRenameOperations", {"/other/Keep.dll", Path.Combine(folder.Path, "Old.dll")})
+                Dim savedState As New Hashtable
+                Using installer As New InstallerClass
+                    installer.Context = New InstallContext
+                    installer.Context.Parameters("AssemblyPath") = folder.Shell
+                    installer.Context.Parameters("DatabaseInstallPath") = "/srv/DocuProData"
+                    installer.Context.Parameters("RequestFromSpoof") = "true"
+                    _Raise(installer, "OnBeforeInstall", savedState)
+                    installer.Install(savedState)
+                    _Raise(installer, "OnCommitted", savedState)
+                End Using
+
+                Assert.Equal({"/other/Keep.dll"}, Registry.GetValue(sessionManager, "PendingFileRenameOperations", Nothing))
+                InstallFolder.WaitFor(Function() InstallFolder.CommandLines(startedShell).Values.Any(Function(x) x.EndsWith(startedShell & " /srv/DocuProData true true")), pollMilliseconds:=2)
+            Finally
+                folder.Kill(startedShell)
+                Environment.CurrentDirectory = currentDirectory
+            End Try
         End Using
     End Sub
 
@@ -54,6 +58,10 @@ Public Class InstallerTests
             Assert.Subset(remaining.ToHashSet, New HashSet(Of String) From {"DocuProShell.exe", "DocuProShell.exe.config", "DocuProUpdater.exe", "WcfDocuProUpdater.dll", "ShellIntegration.dll"})
             Assert.All(remaining, Sub(x) Assert.Matches("^(DocuProUpdater|DocuProShell|WcfDocuProUpdater|Shell)", x))
         End Using
+    End Sub
+
+    Private Shared Sub _Raise(installer As InstallerClass, eventMethod As String, savedState As IDictionary)
+        GetType(Installer).GetMethod(eventMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(installer, {savedState})
     End Sub
 
 End Class
