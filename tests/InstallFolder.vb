@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.ServiceModel
 Imports System.Xml.Linq
 Imports DocuProShell.UpdaterService
@@ -91,8 +92,17 @@ Public Class InstallFolder
         Loop
     End Sub
 
+    ''' <summary>
+    ''' Ends what the test started here, then waits until no System.Threading.Timer is pending in the test
+    ''' domain. Mono's registry saves a changed key from a timer three seconds after the change; when the
+    ''' runner unloads the domain while Mono's timer thread is sorting two or more timers, the runner never
+    ''' ends.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Kill(Path)
+        Dim scheduler = GetType(Threading.Timer).GetNestedType("Scheduler", BindingFlags.NonPublic)
+        Dim pending = CType(scheduler.GetField("list", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(scheduler.GetField("instance", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)), ICollection)
+        WaitFor(Function() pending.Count = 0)
     End Sub
 
     Public Sub Kill(path As String)
