@@ -44,7 +44,7 @@ Public Class ShellTests
             Dim copied = {"DocuPro.exe", "ReleaseNotes.txt"}.Select(Function(x) Path.Combine(folder.Path, x)).ToList
 
             folder.StartShell()
-            InstallFolder.WaitFor(Function() File.Exists(started))
+            InstallFolder.WaitFor(Function() File.ReadAllLines(started).Length = 1)
             Assert.Equal({"true"}, File.ReadAllLines(started))
             Assert.Equal(File.ReadAllBytes(Path.Combine(InstallFolder.Example, "Install Files", "ReleaseNotes.txt")), File.ReadAllBytes(copied(1)))
             Assert.NotEqual("", folder.Setting("LastUpdate"))
