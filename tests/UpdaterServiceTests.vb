@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Xml.Linq
 Imports Xunit
 
 Public Class UpdaterServiceTests
@@ -9,6 +10,16 @@ Public Class UpdaterServiceTests
             folder.StartService()
             Assert.Matches("^net\.tcp://localhost:\d+/DocuProUpdaterService$", folder.Setting("ServiceAddress"))
             Assert.True(folder.Client.SayHello)
+        End Using
+
+        ' Without the key in the shell's config, the service writes why beside itself and stops.
+        Using folder As New InstallFolder
+            Dim config = XDocument.Load(folder.Shell & ".config")
+            config.Root.Element("appSettings").Elements("add").First(Function(x) x.@key = "ServiceAddress").Remove()
+            config.Save(folder.Shell & ".config")
+            folder.Run("mono-service", $"-l:{folder.Path}/service.lock -d:{folder.Path} DocuProUpdater.exe").WaitForExit()
+            InstallFolder.WaitFor(Function() File.ReadAllText(Path.Combine(folder.Path, "myLog.txt")) <> "")
+            InstallFolder.WaitFor(Function() InstallFolder.CommandLines(folder.Path).Count = 0)
         End Using
     End Sub
 

@@ -46,9 +46,11 @@ Public Class ServiceMain
 
         Catch ex As Exception
 
-            Using outfile As New System.IO.StreamWriter("C:\Test\myLog.txt", False)
+            Using outfile As New System.IO.StreamWriter(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "myLog.txt"), False)
                 outfile.WriteLine(ex.Message)
             End Using
+            ' Thrown on, so the service manager reports that the service failed to start.
+            Throw
 
         End Try
     End Sub
