@@ -59,13 +59,14 @@ Public Class InstallFolder
     End Function
 
     ''' <summary>
-    ''' The command lines of the processes that run from the given path.
+    ''' The command lines of the processes that run from the given path, their arguments separated by
+    ''' NUL characters as /proc holds them.
     ''' </summary>
     Public Shared Function CommandLines(path As String) As Dictionary(Of Integer, String)
         Dim result As New Dictionary(Of Integer, String)
         For Each procFolder In Directory.GetDirectories("/proc").Where(Function(x) IsNumeric(IO.Path.GetFileName(x)))
             Try
-                Dim commandLine = File.ReadAllText(procFolder & "/cmdline").Replace(vbNullChar, " ").Trim
+                Dim commandLine = File.ReadAllText(procFolder & "/cmdline").TrimEnd(vbNullChar)
                 If commandLine.Contains(path) Then result.Add(CInt(IO.Path.GetFileName(procFolder)), commandLine)
             Catch ex As IOException
             Catch ex As UnauthorizedAccessException

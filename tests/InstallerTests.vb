@@ -22,20 +22,20 @@ Public Class InstallerTests
         Dim currentDirectory = Environment.CurrentDirectory
         Using folder As New InstallFolder
             Try
-                Registry.SetValue(sessionManager, "PendingFileRenameOperations", {"/other/Keep.dll", Path.Combine(folder.Path, "Old.dll")})
+                Registry.SetValue(sessionManager, "PendingFileRenameOperations", {"/other/Keep.dll", "", Path.Combine(folder.Path, "Old.dll"), ""})
                 Dim savedState As New Hashtable
                 Using installer As New InstallerClass
                     installer.Context = New InstallContext
                     installer.Context.Parameters("AssemblyPath") = folder.Shell
-                    installer.Context.Parameters("DatabaseInstallPath") = "/srv/DocuProData"
+                    installer.Context.Parameters("DatabaseInstallPath") = "/srv/Docu Pro Data"
                     installer.Context.Parameters("RequestFromSpoof") = "true"
                     _Raise(installer, "OnBeforeInstall", savedState)
                     installer.Install(savedState)
                     _Raise(installer, "OnCommitted", savedState)
                 End Using
 
-                Assert.Equal({"/other/Keep.dll"}, Registry.GetValue(sessionManager, "PendingFileRenameOperations", Nothing))
-                InstallFolder.WaitFor(Function() InstallFolder.CommandLines(startedShell).Values.Any(Function(x) x.EndsWith(startedShell & " /srv/DocuProData true true")), pollMilliseconds:=2)
+                Assert.Equal({"/other/Keep.dll", ""}, Registry.GetValue(sessionManager, "PendingFileRenameOperations", Nothing))
+                InstallFolder.WaitFor(Function() InstallFolder.CommandLines(startedShell).Values.Any(Function(x) x.EndsWith(String.Join(vbNullChar, startedShell, "/srv/Docu Pro Data", "true", "true"))), pollMilliseconds:=2)
             Finally
                 folder.Kill(startedShell)
                 Environment.CurrentDirectory = currentDirectory

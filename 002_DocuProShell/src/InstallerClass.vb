@@ -59,12 +59,15 @@ Imports System.Linq
     Private Sub MyInstaller_Committed(sender As Object, e As System.Configuration.Install.InstallEventArgs)
         Try
             Dim _params As New Classes.CustomParameters(e.SavedState)
+            ' Quoted, so that a path with spaces stays one argument; trailing backslashes are doubled,
+            ' so that they do not escape the closing quote.
+            Dim installPathArgument As String = """" & Text.RegularExpressions.Regex.Replace(_params.DatabaseInstallPath, "(\\+)$", "$1$1") & """"
 
             Try
                 ' Arguments are the install path, a literal "true" and RequestFromSpoof. Main
                 ' reads the third argument as the spoofed-user flag. A False return or an
                 ' exception falls through to the plain start below.
-                If Not Classes.ProcessAsUser.Launch(System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location) & "\DocuProShell.exe " & _params.DatabaseInstallPath & " true " & _params.RequestFromSpoof) Then Throw New Exception("Failed to emulate user.")
+                If Not Classes.ProcessAsUser.Launch(System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location) & "\DocuProShell.exe " & installPathArgument & " true " & _params.RequestFromSpoof) Then Throw New Exception("Failed to emulate user.")
             Catch ex As Exception
 
                 ' Fallback start in the installer's own account.
@@ -75,7 +78,7 @@ Imports System.Linq
                 'Use ProcessWindowStyle.Normal for a window visible
                 startInfo.WindowStyle = ProcessWindowStyle.Normal
                 'Pass arguments to your process like a standard console program
-                startInfo.Arguments = _params.DatabaseInstallPath & " true " & _params.RequestFromSpoof
+                startInfo.Arguments = installPathArgument & " true " & _params.RequestFromSpoof
                 'Set WorkingDirectory for your process
                 System.IO.Directory.SetCurrentDirectory(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location))
                 'Start your process with this call
@@ -161,7 +164,8 @@ Imports System.Linq
 
     ''' <summary>
     ''' Deletions scheduled by an earlier uninstall would otherwise remove freshly installed files
-    ''' at the next reboot. So entries naming the install folder are dropped before installing.
+    ''' at the next reboot. So the source/target pairs naming the install folder are dropped before
+    ''' installing.
     ''' </summary>
     Private Sub MyInstaller_BeforeInstalling(sender As Object, e As System.Configuration.Install.InstallEventArgs)
         Dim location As String = System.IO.Path.GetDirectoryName(Context.Parameters("AssemblyPath"))
@@ -180,14 +184,17 @@ Imports System.Linq
             pendingRenames = pendingReboots.ToList
             newPendingRenames = New List(Of String)
 
-            For Each p As String In pendingRenames
+            For i As Integer = 0 To pendingRenames.Count - 1 Step 2
+                ' Entries come in source/target pairs (an empty target deletes the source), and a pair
+                ' is kept or dropped whole.
+                Dim p As List(Of String) = pendingRenames.Skip(i).Take(2).ToList
                 Try
-                    logFileName &= p & System.Environment.NewLine
+                    logFileName &= String.Join(System.Environment.NewLine, p) & System.Environment.NewLine
                     ' Plain case-sensitive substring match against the install folder.
-                    If Not p.Contains(location) Then
+                    If Not p.Any(Function(x) x.Contains(location)) Then
                         'No need to delete entries in the pendingRenames List because it isn't saved
                         'Saves all except those that contain our install path
-                        newPendingRenames.Add(p)
+                        newPendingRenames.AddRange(p)
                     End If
                 Catch ex As Exception
                     logFileName &= ex.Message & System.Environment.NewLine
