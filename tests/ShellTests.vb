@@ -68,6 +68,10 @@ Public Class ShellTests
             folder.Client.WriteUpdatePath(updateSource, folder.Shell)
             _ShowsWindow(folder, "Missing Definition")
 
+            Dim missingFile = <ProductDefinition><UpdateFileElement><Name>Help.chm</Name></UpdateFileElement></ProductDefinition>
+            missingFile.Save(Path.Combine(updateSource, "Install Files", "ProductDefinition.xml"))
+            _ShowsWindow(folder, "File Not Found")
+
             Dim definition = <ProductDefinition><%= _Prerequisite("Scanner driver", "File", <FilePath>/no/such/driver</FilePath>) %></ProductDefinition>
             definition.Save(Path.Combine(updateSource, "Install Files", "ProductDefinition.xml"))
             _ShowsWindow(folder, "Prerequisite Check")
@@ -81,6 +85,9 @@ Public Class ShellTests
     Public Sub PrerequisiteRulesListWhatIsMissing()
         Const runtimeKey = "HKEY_LOCAL_MACHINE\SOFTWARE\DocuProTests\Runtime"
         Registry.SetValue(runtimeKey, "Version", "4.8.1")
+        Using software = RegistryHelpers.GetRegistryKey()
+            Assert.Contains("DocuProTests", software.GetSubKeyNames, StringComparer.OrdinalIgnoreCase)
+        End Using
         Using folder As New InstallFolder
             folder.StartService()
             Dim definitionPath = Path.Combine(folder.Home, "ProductDefinition.xml")

@@ -50,10 +50,11 @@ Public Class StartSplash
     Private Sub _AttemptVerifyService()
         Dim result As Boolean = True
         Try
-            Dim _sc As ServiceController = New ServiceController(update_service_name)
-            If _sc.Status <> ServiceControllerStatus.Running Then
-                _sc.Start()
-            End If
+            Using _sc As ServiceController = New ServiceController(update_service_name)
+                If _sc.Status <> ServiceControllerStatus.Running Then
+                    _sc.Start()
+                End If
+            End Using
         Catch ex As InvalidOperationException
 
         Catch ex As NotImplementedException
@@ -238,6 +239,7 @@ Public Class StartSplash
                         client.WriteLog(_logFile, "Successfully wrote  -- " & Now.ToShortDateString & " " & Now.ToLongTimeString)
                     Catch ex As Exception
                         client.WriteLog(_logFile, ex.Message)
+                        Throw
                     End Try
 
                     Try
@@ -255,7 +257,7 @@ Public Class StartSplash
                             result.Status = DocumentProUpdateCompletedStatus.IsComplete
                         End If
                     Catch ex As Exception
-                        MessageBox.Show(Me, $"Error attempting to get user settings file: {ex.ToString}. User MyDocuments Folder: {My.Computer.FileSystem.SpecialDirectories.MyDocuments}", "Error Opening Document Pro", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show($"Error attempting to get user settings file: {ex.ToString}. User MyDocuments Folder: {My.Computer.FileSystem.SpecialDirectories.MyDocuments}", "Error Opening Document Pro", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
                 End If
             Finally
@@ -269,6 +271,7 @@ Public Class StartSplash
             Return result
         Catch ex As FileNotFoundException
             MessageBox.Show("Encountered an issue accessing a file:" & System.Environment.NewLine & _updateSource & System.Environment.NewLine & System.Environment.NewLine & String.Format("File: {0}", ex.FileName) & System.Environment.NewLine & System.Environment.NewLine & String.Format("User MyDocuments Folder: {0}", My.Computer.FileSystem.SpecialDirectories.MyDocuments), "File Not Found", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            result.Status = DocumentProUpdateCompletedStatus.IsError
         Catch ex As Exception
             If Not _clientFaulted Then
                 If ex.Message.ToLower.Contains("access is denied") Then
@@ -342,7 +345,7 @@ Public Class StartSplash
                                 client.WriteLog(_logFile, $"        Registry key {regKeyProd.RegistryKey}:{regKeyProd.RegistrySubkey} does not equasl compare value.")
                             End If
                         ElseIf regKeyProd.RegistrySubkeyCompareDataType = PreRequisiteRegistrySubkeyCompareDataType.Numeric Then
-                            If (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareDataType))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareValue))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareOperator))) AndAlso (IsNumeric(regKeyProd.RegistrySubkeyCompareValue)) Then
+                            If (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareDataType))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareValue))) AndAlso (Not (String.IsNullOrWhiteSpace(regKeyProd.RegistrySubkeyCompareOperator))) AndAlso (IsNumeric(regKeyProd.RegistrySubkeyCompareValue)) AndAlso (IsNumeric(registrySubkeyValue.ToString.Replace(".", String.Empty))) Then
                                 client.WriteLog(_logFile, $"        Checking Registry key {regKeyProd.RegistryKey}:{regKeyProd.RegistrySubkey} numeric comparison")
                                 Dim numericValue As Long = registrySubkeyValue.ToString.Replace(".", String.Empty)
                                 Select Case regKeyProd.RegistrySubkeyCompareOperator
@@ -478,7 +481,6 @@ Public Class StartSplash
         Try
             e.Result = _StartUpdate(e.Argument)
         Catch ex As Exception
-            e.Cancel = True
             e.Result = ex
         End Try
     End Sub
@@ -491,7 +493,7 @@ Public Class StartSplash
     End Sub
 
     Private Sub UpdateBackgroundWorker_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles UpdateBackgroundWorker.RunWorkerCompleted
-        If Not e.Cancelled Then
+        If TypeOf e.Result IsNot Exception Then
             Dim result As UpdateCompleteResult = e.Result
             Select Case result.Status
                 Case DocumentProUpdateCompletedStatus.IsUpdated

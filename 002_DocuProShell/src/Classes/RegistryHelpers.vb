@@ -6,7 +6,7 @@ Namespace Classes
 Public Class RegistryHelpers
 
     Public Shared Function GetRegistryKey() As Microsoft.Win32.RegistryKey
-        Return GetRegistryKey(Nothing)
+        Return GetRegistryKey(String.Empty)
     End Function
 
     ''' <summary>
