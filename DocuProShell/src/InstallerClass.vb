@@ -111,17 +111,17 @@ Imports System.Linq
     ''' <summary>
     ''' Add throws when the key already exists, so existing entries are overwritten instead.
     ''' </summary>
-    Private Sub SaveCustomParametersInStateSaverDictionary(stateSaver As IDictionary, customParameters__1 As Classes.CustomParameters)
+    Private Sub SaveCustomParametersInStateSaverDictionary(stateSaver As IDictionary, customParameters As Classes.CustomParameters)
         'Adding CommandLine values to StateSaver for use in Uninstall
         If stateSaver.Contains("DatabaseInstallPath") Then
-            stateSaver("DatabaseInstallPath") = customParameters__1.DatabaseInstallPath
+            stateSaver("DatabaseInstallPath") = customParameters.DatabaseInstallPath
         Else
-            stateSaver.Add("DatabaseInstallPath", customParameters__1.DatabaseInstallPath)
+            stateSaver.Add("DatabaseInstallPath", customParameters.DatabaseInstallPath)
         End If
         If stateSaver.Contains("RequestFromSpoof") Then
-            stateSaver("RequestFromSpoof") = customParameters__1.RequestFromSpoof
+            stateSaver("RequestFromSpoof") = customParameters.RequestFromSpoof
         Else
-            stateSaver.Add("RequestFromSpoof", customParameters__1.RequestFromSpoof)
+            stateSaver.Add("RequestFromSpoof", customParameters.RequestFromSpoof)
         End If
     End Sub
 
@@ -169,7 +169,7 @@ Imports System.Linq
     ''' </summary>
     Private Sub MyInstaller_BeforeInstalling(sender As Object, e As System.Configuration.Install.InstallEventArgs)
         Dim location As String = System.IO.Path.GetDirectoryName(Context.Parameters("AssemblyPath"))
-        Dim logFileName As String = location & System.Environment.NewLine
+        Dim logText As String = location & System.Environment.NewLine
 
         Dim pendingReboots() As String
         Dim pendingRenames As List(Of String)
@@ -187,24 +187,24 @@ Imports System.Linq
             For i As Integer = 0 To pendingRenames.Count - 1 Step 2
                 ' Entries come in source/target pairs (an empty target deletes the source), and a pair
                 ' is kept or dropped whole.
-                Dim p As List(Of String) = pendingRenames.Skip(i).Take(2).ToList
+                Dim pair As List(Of String) = pendingRenames.Skip(i).Take(2).ToList
                 Try
-                    logFileName &= String.Join(System.Environment.NewLine, p) & System.Environment.NewLine
+                    logText &= String.Join(System.Environment.NewLine, pair) & System.Environment.NewLine
                     ' Plain case-sensitive substring match against the install folder.
-                    If Not p.Any(Function(x) x.Contains(location)) Then
+                    If Not pair.Any(Function(x) x.Contains(location)) Then
                         'No need to delete entries in the pendingRenames List because it isn't saved
                         'Saves all except those that contain our install path
-                        newPendingRenames.AddRange(p)
+                        newPendingRenames.AddRange(pair)
                     End If
                 Catch ex As Exception
-                    logFileName &= ex.Message & System.Environment.NewLine
+                    logText &= ex.Message & System.Environment.NewLine
                 End Try
             Next
 
             'HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Session Manager
             Registry.SetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Session Manager", "PendingFileRenameOperations", newPendingRenames.ToArray)
         Catch ex As Exception
-            logFileName &= ex.Message & System.Environment.NewLine
+            logText &= ex.Message & System.Environment.NewLine
         End Try
     End Sub
 
@@ -216,9 +216,9 @@ Imports System.Linq
         Try
             Dim installLocation As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
             Call _DeleteDirectory(installLocation)
-            Dim dattributes As New IO.DirectoryInfo(installLocation)
+            Dim installDirectory As New IO.DirectoryInfo(installLocation)
             ' A reboot-time directory delete succeeds only if the folder is empty by then.
-            If dattributes.Exists Then Call MoveFileEx(installLocation, Nothing, MoveFileFlags.MOVEFILE_DELAY_UNTIL_REBOOT)
+            If installDirectory.Exists Then Call MoveFileEx(installLocation, Nothing, MoveFileFlags.MOVEFILE_DELAY_UNTIL_REBOOT)
         Catch ex As Exception
 
         End Try
@@ -234,9 +234,9 @@ Imports System.Linq
             If System.IO.Directory.Exists(targetDirectory) Then
                 'Get the list of files in this directory and delete them
                 For Each fileName As String In System.IO.Directory.GetFiles(targetDirectory)
-                    Dim fileNameS As String = System.IO.Path.GetFileName(fileName)
+                    Dim fileNameOnly As String = System.IO.Path.GetFileName(fileName)
                     Try
-                        If Not (fileNameS.StartsWith("DocuProUpdater") Or fileNameS.StartsWith("DocuProShell") Or fileNameS.StartsWith("WcfDocuProUpdater") Or fileNameS.StartsWith("Shell")) Then System.IO.File.Delete(fileName)
+                        If Not (fileNameOnly.StartsWith("DocuProUpdater") Or fileNameOnly.StartsWith("DocuProShell") Or fileNameOnly.StartsWith("WcfDocuProUpdater") Or fileNameOnly.StartsWith("Shell")) Then System.IO.File.Delete(fileName)
                     Catch ex As Exception
                         Try
                             ' A failed delete, such as a locked file, is retried at the next
