@@ -3,37 +3,35 @@ Imports DocuProShell.Classes
 Module MainModule
     <STAThread()>
     Public Sub Main(Optional args() As String = Nothing)
-        Dim origForm As New StartSplash
-        Dim origArgs() As String
-        origArgs = Environment.GetCommandLineArgs
+        Dim splashForm As New StartSplash
 
         If args IsNot Nothing AndAlso args.Count > 0 Then
-            origForm.InstallPathArgument = args(0)
-            origForm.FromInstaller = True
+            splashForm.InstallPathArgument = args(0)
+            splashForm.FromInstaller = True
 
             If args.Count >= 3 Then
-                origForm.SpoofedUser = (args(2) = "true")
+                splashForm.SpoofedUser = (args(2) = "true")
             End If
         End If
 
-        Application.Run(origForm)
+        Application.Run(splashForm)
     End Sub
 
     ''' <summary>
     ''' True only when the user's domain name matches, ignoring case. A failed lookup gives False.
     ''' </summary>
     Public Function IsRunningLocal(Optional ignoreCheckBox As Boolean = False) As Boolean
-        Dim dnsTests As Boolean
+        Dim isDevDomain As Boolean
 
         Try
-            dnsTests = (Environment.UserDomainName.Equals("DEVDOMAIN", StringComparison.OrdinalIgnoreCase))
+            isDevDomain = (Environment.UserDomainName.Equals("DEVDOMAIN", StringComparison.OrdinalIgnoreCase))
         Catch ex As PlatformNotSupportedException
-            dnsTests = False
+            isDevDomain = False
         Catch ex As InvalidOperationException
-            dnsTests = False
+            isDevDomain = False
         End Try
 
-        Return dnsTests
+        Return isDevDomain
     End Function
 
 End Module

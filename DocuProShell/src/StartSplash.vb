@@ -48,7 +48,6 @@ Public Class StartSplash
 #Region "Private Methods"
 
     Private Sub _AttemptVerifyService()
-        Dim result As Boolean = True
         Try
             Using _sc As ServiceController = New ServiceController(update_service_name)
                 If _sc.Status <> ServiceControllerStatus.Running Then
@@ -66,7 +65,7 @@ Public Class StartSplash
         _updateSource = ConfigurationManager.AppSettings.Get("UpdatePath")
         _targetPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location)
         _logFile = Path.Combine(_targetPath, "LogFile.txt")
-        Dim createdNetDisk As Boolean = False
+        Dim promptedForPath As Boolean = False
 
 
         Try
@@ -75,7 +74,7 @@ Public Class StartSplash
             Dim binding As NetTcpBinding = New NetTcpBinding()
             Using client As DocuProUpdaterServiceClient = New DocuProUpdaterServiceClient(binding, endpointAddress)
                 Try
-                    _clientFaulted = client.SayHello
+                    client.SayHello()
                     _clientFaulted = (client.InnerChannel.State = CommunicationState.Faulted)
                 Catch ex As Exception
                     _clientFaulted = True
@@ -87,7 +86,7 @@ Public Class StartSplash
                             _updateSource = InstallPathArgument.Replace("*", " ")
                             client.WriteUpdatePath(_updateSource, Assembly.GetExecutingAssembly.Location)
                         Else
-                            createdNetDisk = True
+                            promptedForPath = True
                             Using pathForm As New UpdatePathForm
                                 If pathForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                                     _updateSource = pathForm.UpdateDirectory
@@ -100,7 +99,7 @@ Public Class StartSplash
                         End If
                     Else
                         If Not New DirectoryInfo(_updateSource).Exists Then
-                            createdNetDisk = True
+                            promptedForPath = True
                             Using pathForm As New UpdatePathForm
                                 pathForm.UpdateDirectory = _updateSource
                                 If pathForm.ShowDialog = Windows.Forms.DialogResult.OK Then
@@ -126,7 +125,7 @@ Public Class StartSplash
             If Not _clientFaulted Then
                 Throw ex
             Else
-                If createdNetDisk Then
+                If promptedForPath Then
                     Return False
                 End If
             End If
@@ -138,7 +137,6 @@ Public Class StartSplash
     Private Function _StartUpdate(checkPrerequisites As Boolean) As UpdateCompleteResult
         Dim skipProcessCheck As Boolean
         Dim updateCarriedOut As Boolean = False
-        Dim progressTextToUser As Object = String.Empty
         Dim result As New UpdateCompleteResult
         Try
 
@@ -154,7 +152,7 @@ Public Class StartSplash
             Try
                 If Not _clientFaulted Then
                     Try
-                        _clientFaulted = client.SayHello
+                        client.SayHello()
                         _clientFaulted = (client.InnerChannel.State = CommunicationState.Faulted)
                     Catch ex As Exception
                         _clientFaulted = True
@@ -199,9 +197,9 @@ Public Class StartSplash
                                 End If
 
                                 If Not skipFile Then
-                                    Dim tempDestinationPath As String = Path.Combine(_targetPath, serverDefFile.Name)
+                                    Dim destinationPath As String = Path.Combine(_targetPath, serverDefFile.Name)
                                     Dim sourceFilePath As String = Path.Combine(sourceInstallDir, serverDefFile.Name)
-                                    If Not _IsInsideFolder(_targetPath, tempDestinationPath) OrElse Not _IsInsideFolder(sourceInstallDir, sourceFilePath) Then
+                                    If Not _IsInsideFolder(_targetPath, destinationPath) OrElse Not _IsInsideFolder(sourceInstallDir, sourceFilePath) Then
                                         client.WriteLog(_logFile, "Skipped " & serverDefFile.Name & " because it resolves outside the installation folder. (" & Now.ToShortDateString & " " & Now.ToLongTimeString & ")")
                                         Continue For
                                     End If
@@ -213,12 +211,11 @@ Public Class StartSplash
                                             Return result
                                         End If
                                     End If
-                                    progressTextToUser = "Installing updates..."
-                                    UpdateBackgroundWorker.ReportProgress(0, progressTextToUser)
+                                    UpdateBackgroundWorker.ReportProgress(0, "Installing updates...")
                                     updateCarriedOut = True
-                                    Dim fileCopyToTarget As Boolean = client.CopyStream(File.ReadAllBytes(sourceFilePath), tempDestinationPath, _logFile)
+                                    Dim fileCopyToTarget As Boolean = client.CopyStream(File.ReadAllBytes(sourceFilePath), destinationPath, _logFile)
                                     If (Not fileCopyToTarget) Then
-                                        client.WriteLog(_logFile, "Failed writing " & tempDestinationPath & ".  See exception above. (" & Now.ToShortDateString & " " & Now.ToLongTimeString & ")")
+                                        client.WriteLog(_logFile, "Failed writing " & destinationPath & ".  See exception above. (" & Now.ToShortDateString & " " & Now.ToLongTimeString & ")")
                                         MessageBox.Show("Some of the files Document Pro needs to update are currently locked or in use.  Please ensure that there are no instances of Document Pro running and try again." & System.Environment.NewLine & System.Environment.NewLine & "If this problem persists, you may need to restart your computer to finish updating." & System.Environment.NewLine & System.Environment.NewLine & "Please contact support if you require assistance.", "Cannot Update", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                         result.Status = DocumentProUpdateCompletedStatus.IsError
                                         Return result
@@ -228,11 +225,9 @@ Public Class StartSplash
 
                             If updateCarriedOut Then
                                 client.WriteLastUpdate(Assembly.GetExecutingAssembly.Location, Now.ToShortDateString & " " & Now.ToShortTimeString)
-                                progressTextToUser = "Update successful"
-                                UpdateBackgroundWorker.ReportProgress(0, progressTextToUser)
+                                UpdateBackgroundWorker.ReportProgress(0, "Update successful")
                             Else
-                                progressTextToUser = "Starting Document Pro"
-                                UpdateBackgroundWorker.ReportProgress(0, progressTextToUser)
+                                UpdateBackgroundWorker.ReportProgress(0, "Starting Document Pro")
                             End If
                         End If
 
@@ -244,8 +239,7 @@ Public Class StartSplash
 
                     Try
                         Dim userSettingsFile As String = IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.MyDocuments, "DocuProSettings.dpx")
-                        Dim userSettingsFileExists As Boolean = File.Exists(userSettingsFile)
-                        If Not userSettingsFileExists Then
+                        If Not File.Exists(userSettingsFile) Then
                             Dim sourceDefaultSettingsFile As String = IO.Path.Combine(Path.Combine(_updateSource, "Defaults"), "DocuProSettings.dpx")
                             If File.Exists(sourceDefaultSettingsFile) Then
                                 client.CopyStream(File.ReadAllBytes(sourceDefaultSettingsFile), userSettingsFile, _logFile)
@@ -296,9 +290,9 @@ Public Class StartSplash
         File.AppendAllLines(_logFile, {message})
     End Sub
 
-    Private Sub _ProcessPrerequisites(sourceMaster As String, returnResult As UpdateCompleteResult, client As DocuProUpdaterServiceClient)
+    Private Sub _ProcessPrerequisites(productDefinitionPath As String, returnResult As UpdateCompleteResult, client As DocuProUpdaterServiceClient)
         Dim outputMessage As New System.Text.StringBuilder
-        Dim prerequisiteInstallFiles As List(Of PreRequisiteElement) = ProductDefinition.GetPrerequisites(sourceMaster)
+        Dim prerequisiteInstallFiles As List(Of PreRequisiteElement) = ProductDefinition.GetPrerequisites(productDefinitionPath)
         outputMessage.AppendLine("The following prerequisites are not installed:")
         outputMessage.AppendLine()
         For Each prereq As PreRequisiteElement In prerequisiteInstallFiles
