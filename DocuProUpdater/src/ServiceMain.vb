@@ -64,7 +64,7 @@ Public Class ServiceMain
     End Sub
 
     Private Function _validateHostAddress(hostAddress As String) As String
-        Dim outHostAdress As String = hostAddress
+        Dim outHostAddress As String = hostAddress
         Try
             Dim addressAry As String() = hostAddress.Split(":")
             Dim intPort As Integer
@@ -79,21 +79,20 @@ Public Class ServiceMain
             ' Tries one port after another, upward from the starting port, until one has no active
             ' listener.
             Do While blnFound = False
-                Dim blnIsAvailable As Boolean = IsTCPPortAvailable(intPort)
-                If blnIsAvailable = True Then
+                If IsTCPPortAvailable(intPort) Then
                     blnFound = True
                 Else
                     intPort += 1
                 End If
             Loop
 
-            outHostAdress = String.Format("{0}:{1}:{2}", addressAry(0), addressAry(1), intPort)
+            outHostAddress = String.Format("{0}:{1}:{2}", addressAry(0), addressAry(1), intPort)
 
         Catch ex As Exception
 
         End Try
         ' If anything above throws, the address comes back unchanged.
-        Return outHostAdress
+        Return outHostAddress
 
     End Function
 
